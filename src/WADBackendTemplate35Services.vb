@@ -482,7 +482,10 @@ abortOn:
                                               ByVal iQueryViewId As String, _
                                               ByVal itQueryView As RSZW_QUERYVIEWTable, _
                                               ByVal iTechNameOnly As Boolean) As Boolean
-
+        For Each ldQueryView As RSZW_QUERYVIEW In itQueryView
+            If ldQueryView.QUERYVIEWID = iQueryViewId Then Return True
+        Next
+        Return False
     End Function
 
     'rebuild backend items structure
@@ -496,14 +499,18 @@ abortOn:
                     ByVal itItemAttr As RSZW_ITEMATTRTable, _
                     ByVal itItemBlobInfo As RSZW_BLOBINFOTable, _
                     ByVal itItemBlobData As RSZW_BLOBDATATable) As XmlElement
-        'Merge current BE structures: find item, maybe delete it if not valid:
+        'Merge current BE structures: find item and rebuild it with its attributes:
         For Each ldItem As RSZW_ITEM In itItem
             If ldItem.ITEMID = iItemId Then
-                'delete or return or mark invalid
-                Debug.Fail("TODOTHIS!", "")
+                Dim elLibItem As XmlElement = New XmlDocument().CreateElement("libitem")
+                elLibItem.SetAttribute("name", iItemId)
+                For Each ldItemAttr As RSZW_ITEMATTR In itItemAttr
+                    If ldItemAttr.ITEMID = iItemId Then elLibItem.SetAttribute(ldItemAttr.ATTRNAME, ldItemAttr.VALUE)
+                Next
+                Return elLibItem
             End If
         Next
-
+        Return Nothing
     End Function
 
     'Cache the template blob data incoming RFCs.
@@ -528,7 +535,13 @@ abortOn:
     '  information about ALL items, in the template and NOT in the template.
     Private Shared Function MergeBEHasReferencedObjects(ByVal iTemplate As IWebTemplate) As Boolean
         Dim found As Boolean = False
-        Return False
+        For Each elItem As XmlElement In iTemplate.ItemTags
+            If WebItemTag.LibItem(elItem) IsNot Nothing Then found = True
+        Next
+        For Each iDP As IWebDataProvider In iTemplate.DataProvider
+            If Not iDP.ViewIsInitialized AndAlso Len(iDP.TechnicalName) > 0 Then found = True
+        Next
+        Return found
     End Function
 
 

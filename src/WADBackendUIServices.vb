@@ -557,6 +557,7 @@ Public Class WADBackendUIServices
                     wad.WADServices.WADRFCMessageDisplay.processRFCResult(lMessageTable, lRfcReturnCode, lSMesg, "RSWAD_URL_GET")
                 End If
             End If
+            Return lRfcReturnCode = 0
         End If
 
     End Function

@@ -29,7 +29,7 @@ Friend Class WADIViewGenerator
     Private Shared mURL As String
     '~END
 
-    Private Shared Sub GenerateiViewFile(ByVal iUrl As String, ByVal iTemplate As WebTemplate, ByVal iFullFilename As String)
+    Friend Shared Sub GenerateiViewFile(ByVal iUrl As String, ByVal iTemplate As WebTemplate, ByVal iFullFilename As String)
         Dim lwholeIView As String
 
         'parametertags

@@ -182,6 +182,8 @@ Public Class WADOSDialogues
                 Return Nothing
             End If
             Dim SCtemp As New WADObjectSaveContext(osSaveResult)
+            aTechName = SCtemp.TechName
+            aText = SCtemp.Text
             common.BExTrace.TraceLog("User selected Template '" & SCtemp.ToString)
             Return SCtemp
         Else
