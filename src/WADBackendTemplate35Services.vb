@@ -482,6 +482,8 @@ abortOn:
                                               ByVal iQueryViewId As String, _
                                               ByVal itQueryView As RSZW_QUERYVIEWTable, _
                                               ByVal iTechNameOnly As Boolean) As Boolean
+        ' A view read already is not asked for again (see GetReferencedObjects): nothing to merge.
+        If iDP.ViewIsInitialized Then Return True
         For Each ldQueryView As RSZW_QUERYVIEW In itQueryView
             If ldQueryView.QUERYVIEWID = iQueryViewId Then Return True
         Next
