@@ -9,7 +9,7 @@ fi
 dotnet build tests/comsapbietwadWADBackend.Tests.vbproj -nologo -v q || exit 1
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 log=$(mktemp)
-xvfb-run -a mono "$runner" tests/bin/Debug/net48/comsapbietwadWADBackend.Tests.dll -noappdomain -parallel none 2>&1 | tee "$log"
+timeout 1200 xvfb-run -a mono "$runner" tests/bin/Debug/net48/comsapbietwadWADBackend.Tests.dll -noappdomain -parallel none 2>&1 | tee "$log"
 rc=${PIPESTATUS[0]}
 summary=$(grep -o 'Total: [0-9]*, Errors: [0-9]*, Failed: [0-9]*' "$log" | tail -n 1)
 total=$(sed 's/Total: \([0-9]*\).*/\1/' <<<"$summary"); errors=$(sed 's/.*Errors: \([0-9]*\).*/\1/' <<<"$summary")
