@@ -137,9 +137,8 @@ Namespace com.sap.bi.et.Communication
                 eRC = 8
                 Return
             End If
-            ' same lock key as StandInServer.Enqueue
-            Dim lHolder As String = Nothing
-            If lServer.Locks.TryGetValue("HT/" & lParam.TMPLID.ToUpperInvariant(), lHolder) AndAlso lHolder <> lServer.User Then
+            Dim lHolder As String = lServer.LockHolder("HT", lParam.TMPLID)
+            If lHolder IsNot Nothing AndAlso lHolder <> lServer.User Then
                 StandInServer.Log("template " & lParam.TMPLID & " is locked by " & lHolder)
                 eRC = 8
                 Return

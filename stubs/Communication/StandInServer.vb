@@ -41,8 +41,8 @@ Namespace com.sap.bi.et.Communication
         Public Roles As New List(Of StandInRole)
         ''' <summary>Open history, newest first.</summary>
         Public History As New List(Of StandInObject)
-        ''' <summary>Held locks: key ObjType &amp; "/" &amp; ObjID, value the user holding it.</summary>
-        Public Locks As New Dictionary(Of String, String)
+        ''' <summary>Held locks: key from LockKey, value the user holding it.</summary>
+        Private Locks As New Dictionary(Of String, String)
 
         ''' <summary>The connected server; throws before log-on, as a call to an unconnected system fails.</summary>
         Public Shared ReadOnly Property Current() As StandInServer
@@ -107,7 +107,7 @@ Namespace com.sap.bi.et.Communication
                 If lObj IsNot Nothing Then lServer.History.Add(lObj)
             Next
             For Each lEl As XmlElement In lRoot.SelectNodes("lock")
-                lServer.Locks(lEl.GetAttribute("type") & "/" & lEl.GetAttribute("name")) = lEl.GetAttribute("user")
+                lServer.Locks(LockKey(lEl.GetAttribute("type"), lEl.GetAttribute("name"))) = lEl.GetAttribute("user")
             Next
             Return lServer
         End Function
@@ -127,18 +127,28 @@ Namespace com.sap.bi.et.Communication
 
         ''' <summary>Takes the exclusive lock for the current user: 0, or 8 when anybody holds it already.</summary>
         Public Function Enqueue(ByVal iObjType As String, ByVal iObjID As String) As Integer
-            Dim lKey As String = iObjType & "/" & iObjID.ToUpperInvariant()
-            If Locks.ContainsKey(lKey) Then Return 8
-            Locks(lKey) = User
+            If LockHolder(iObjType, iObjID) IsNot Nothing Then Return 8
+            Locks(LockKey(iObjType, iObjID)) = User
             Return 0
         End Function
 
         ''' <summary>Frees the current user's lock: 0, or 8 when another user holds it.</summary>
         Public Function Dequeue(ByVal iObjType As String, ByVal iObjID As String) As Integer
-            Dim lKey As String = iObjType & "/" & iObjID.ToUpperInvariant()
-            If Locks.ContainsKey(lKey) AndAlso Locks(lKey) <> User Then Return 8
-            Locks.Remove(lKey)
+            Dim lHolder As String = LockHolder(iObjType, iObjID)
+            If lHolder IsNot Nothing AndAlso lHolder <> User Then Return 8
+            Locks.Remove(LockKey(iObjType, iObjID))
             Return 0
+        End Function
+
+        ''' <summary>The user holding the lock on the object, Nothing when it is free.</summary>
+        Public Function LockHolder(ByVal iObjType As String, ByVal iObjID As String) As String
+            Dim lHolder As String = Nothing
+            Locks.TryGetValue(LockKey(iObjType, iObjID), lHolder)
+            Return lHolder
+        End Function
+
+        Private Shared Function LockKey(ByVal iObjType As String, ByVal iObjID As String) As String
+            Return iObjType & "/" & iObjID.ToUpperInvariant()
         End Function
 
         ''' <summary>Writes what the server (or a program it stands in for) does to the log.</summary>
