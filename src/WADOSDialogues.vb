@@ -148,8 +148,8 @@ Public Class WADOSDialogues
                                            ByVal iTitle As String) As Boolean
         Try
             ' The reference is created in the role folder view. A failure is logged and swallowed,
-            ' and the caller is not told.
-            IOpenSaveService.CreateObjectRefInFolder(BExObjects.BExObjectType.webtemplate, iTEchname, iText, _
+            ' and the caller gets False.
+            DoPublishObject = IOpenSaveService.CreateObjectRefInFolder(iObj, iTEchname, iText, _
                                                     OSFolderView.t_role, ipform, iTitle)
         Catch ex As System.Exception
             common.appl.Log.Trace.Exception(ex, "Open Save Services Failure. Breaking the Action.")
@@ -315,6 +315,7 @@ Public Class WADOSDialogues
         Dim r As OSOpenResult = OpenObject(iParentForm, common.BExObjects.BExObjectType.view)
         If Not r Is Nothing Then
             VN = r.SelectedObjectInfo.ObjTechName
+            VText = r.SelectedObjectInfo.ObjText
             Return True
         End If
 
@@ -540,7 +541,7 @@ Public Class WADOSDialogues
             l_Res = IOpenSaveService.PostProcessSaveAsNew(piSaveContext.ToOSSaveAsNewResult())
         Catch ex As System.Exception
             common.appl.Log.Trace.Exception(ex, "Open Save Services Failure. Breaking the Action.")
-            l_Res = Nothing
+            Return False
         End Try
         ' True only when both the history entry and the folder entry were updated. And evaluates
         ' both flags.

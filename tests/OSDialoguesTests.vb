@@ -44,12 +44,14 @@ Public Class OSDialoguesTests
     End Sub
 
     <Fact>
-    Public Sub DoPublishObject_PutsTheTemplateIntoTheChosenRole()
+    Public Sub DoPublishObject_PutsTheObjectIntoTheChosenRole()
         TestSupport.LogOnFresh()
         Dim lAnswer As New DialogAnswer(DialogResult.OK, Sub(f) DialogAnswer.Find(Of ComboBox)(f, "cmbRole").Text = "ZROLE_STOCK")
-        WADOSDialogues.DoPublishObject(BExObjectType.webtemplate, "ZT_SALES", "Sales report", Nothing, "Publish")
+        Assert.True(WADOSDialogues.DoPublishObject(BExObjectType.webtemplate, "ZT_SALES", "Sales report", Nothing, "Publish"))
+        lAnswer = New DialogAnswer(DialogResult.OK, Sub(f) DialogAnswer.Find(Of ComboBox)(f, "cmbRole").Text = "ZROLE_STOCK")
+        Assert.True(WADOSDialogues.DoPublishObject(BExObjectType.query, "ZQ_SALES", "Sales by region", Nothing, "Publish"))
         Dim lRole = StandInServer.Current.Roles.First(Function(r) r.ID = "ZROLE_STOCK")
-        Assert.Contains(lRole.Entries, Function(o) o.TechName = "ZT_SALES")
+        Assert.Equal({"HT ZT_SALES", "QU ZQ_SALES"}, lRole.Entries.Select(Function(o) o.ObjType & " " & o.TechName))
     End Sub
 
     <Fact>
@@ -117,7 +119,7 @@ Public Class OSDialoguesTests
         Assert.Equal({"ZQ_STOCK", "ZSTOCK_C01"}, {lName, lOther})
         lAnswer = New DialogAnswer(DialogResult.OK, Pick("ZV_SALES_2026"))
         Assert.True(WADOSDialogues.OpenView(lName, lOther, Nothing))
-        Assert.Equal("ZV_SALES_2026", lName)
+        Assert.Equal({"ZV_SALES_2026", "Sales 2026"}, {lName, lOther})
         lAnswer = New DialogAnswer(DialogResult.OK, Pick("ZT_LOCKED"))
         Assert.True(WADOSDialogues.OpenTemplate(lName, lMessage, Nothing))
         Assert.Equal("ZT_LOCKED", lName)
@@ -182,11 +184,12 @@ Public Class OSDialoguesTests
     End Sub
 
     <Fact>
-    Public Sub PostProcessSaveAsNew_TrueOnlyWhenHistoryAndRoleAreUpdated()
+    Public Sub PostProcessSaveAsNew_TrueOnlyWhenHistoryAndRoleAreUpdated_FalseWhenTheServiceFails()
         TestSupport.LogOnFresh()
         Assert.True(WADOSDialogues.PostProcessSaveAsNew(New WADObjectSaveContext("HT", "ZT_SALES", "Sales report", "ZROLE_STOCK", "", False)))
         Assert.Contains(StandInServer.Current.Roles.First(Function(r) r.ID = "ZROLE_STOCK").Entries, Function(o) o.TechName = "ZT_SALES")
         Assert.False(WADOSDialogues.PostProcessSaveAsNew(New WADObjectSaveContext("HT", "ZT_SALES", "Sales report", "", "", False)))
+        Assert.False(WADOSDialogues.PostProcessSaveAsNew(New WADObjectSaveContext("ZT_SALES", "Sales report", "ZROLE_STOCK", "")))
     End Sub
 
     <Fact>

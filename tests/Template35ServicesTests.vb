@@ -78,11 +78,12 @@ Public Class Template35ServicesTests
     End Sub
 
     <Fact>
-    Public Sub UploadTemplate_StoresTheFileOnTheServer()
+    Public Sub UploadTemplate_StoresTheFileOnTheServerAndInTheRole()
         TestSupport.LogOnFresh()
         Dim lFile As String = Path.GetTempFileName()
         File.WriteAllText(lFile, "<html><body><item name='T'/></body></html>")
-        Assert.True(WADBackendTemplate35Services.UploadTemplate35(lFile, New WADObjectSaveContext("ZT_NEW", "New report", "", "", False)))
+        Assert.True(WADBackendTemplate35Services.UploadTemplate35(lFile, New WADObjectSaveContext("ZT_NEW", "New report", "ZROLE_STOCK", "", False)))
+        Assert.Contains(com.sap.bi.et.Communication.StandInServer.Current.Roles.First(Function(r) r.ID = "ZROLE_STOCK").Entries, Function(o) o.TechName = "ZT_NEW")
         Dim lTemplate As WebTemplate35 = WADBackendTemplate35Services.LoadTemplate35BW("ZT_NEW", "", Nothing, "")
         Assert.Equal("New report", lTemplate.TxtLG)
         Assert.Contains("<item name=""T"" />", lTemplate.CurrentBestXML)

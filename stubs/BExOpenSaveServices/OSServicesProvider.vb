@@ -121,7 +121,7 @@ Namespace com.sap.bi.et.BExOpenSaveServices
                 lForm.AddRow("Object", lLabel, 16)
                 lForm.AddRow("Role", lRole, 21)
                 If Not lForm.Ask(iParent) OrElse lRole.Text = "" Then Return False
-                AddToRole(FindRole(lServer, lRole.Text), lObj)
+                lServer.AddToRole(lServer.FindRole(lRole.Text), lObj)
                 StandInServer.Log("open/save: " & lObj.ObjType & " " & lObj.TechName & " published in role " & lRole.Text)
                 Return True
             End Using
@@ -142,9 +142,9 @@ Namespace com.sap.bi.et.BExOpenSaveServices
             PutInHistory(lServer, lObj)
             lResult.HistoryEntryUpdated = True
             Dim lLog As String = "open/save: " & lType & " " & lObj.TechName & " put at the head of the history"
-            Dim lRole As StandInRole = FindRole(lServer, iResult.SelectedFolderInfo.FolderID)
+            Dim lRole As StandInRole = lServer.FindRole(iResult.SelectedFolderInfo.FolderID)
             If lRole IsNot Nothing Then
-                AddToRole(lRole, lObj)
+                lServer.AddToRole(lRole, lObj)
                 lResult.FolderEntryUpdated = True
                 lLog &= " and into role " & lRole.ID
             End If
@@ -175,20 +175,9 @@ Namespace com.sap.bi.et.BExOpenSaveServices
             Return lBox
         End Function
 
-        Private Shared Function FindRole(ByVal iServer As StandInServer, ByVal iID As String) As StandInRole
-            For Each lRole As StandInRole In iServer.Roles
-                If String.Equals(lRole.ID, iID, StringComparison.OrdinalIgnoreCase) Then Return lRole
-            Next
-            Return Nothing
-        End Function
-
         Private Shared Sub PutInHistory(ByVal iServer As StandInServer, ByVal iObj As StandInObject)
             iServer.History.Remove(iObj)
             iServer.History.Insert(0, iObj)
-        End Sub
-
-        Private Shared Sub AddToRole(ByVal iRole As StandInRole, ByVal iObj As StandInObject)
-            If Not iRole.Entries.Contains(iObj) Then iRole.Entries.Add(iObj)
         End Sub
 
     End Class

@@ -125,7 +125,8 @@ Namespace com.sap.bi.et.Communication
         End Sub
 
         ''' <summary>Stores the template of the first parameter row with the text and flag of the first template
-        ''' row and the html text. rc 8 for IS_NEW "X" on an existing name or a lock held by another user.</summary>
+        ''' row and the html text, and adds it to the role named in ROLE when the server holds that role.
+        ''' rc 8 for IS_NEW "X" on an existing name or a lock held by another user.</summary>
         Public Sub RZX2_TEMPLATE_SET(ByRef cHtmlText As String, ByRef eRC As Integer, ByVal iParams As RSZW_IPAR_TMPLSETTable, _
                                      ByVal iBlobData As RSZW_BLOBDATATable, ByVal iBlobInfo As RSZW_BLOBINFOTable, _
                                      ByVal iTemplate As RSZW_TEMPLATETable, ByVal cMessage As RSZW_EPAR_TMPLSETTable)
@@ -154,6 +155,8 @@ Namespace com.sap.bi.et.Communication
                 lObj.ItemLib = iTemplate(0).ITEMLIB = "X"
             End If
             lObj.Html = cHtmlText
+            Dim lRole As StandInRole = If(lParam.ROLE Is Nothing OrElse lParam.ROLE.Trim() = "", Nothing, lServer.FindRole(lParam.ROLE.Trim()))
+            If lRole IsNot Nothing Then lServer.AddToRole(lRole, lObj)
             StandInServer.Log("template " & lObj.TechName & " stored")
             eRC = 0
         End Sub

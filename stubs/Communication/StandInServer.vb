@@ -120,6 +120,19 @@ Namespace com.sap.bi.et.Communication
             Return Nothing
         End Function
 
+        ''' <summary>The role with that ID, case-insensitive; Nothing when the server has none.</summary>
+        Public Function FindRole(ByVal iID As String) As StandInRole
+            For Each lRole As StandInRole In Roles
+                If String.Equals(lRole.ID, iID, StringComparison.OrdinalIgnoreCase) Then Return lRole
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>Adds a reference to the object to the role, once.</summary>
+        Public Sub AddToRole(ByVal iRole As StandInRole, ByVal iObj As StandInObject)
+            If Not iRole.Entries.Contains(iObj) Then iRole.Entries.Add(iObj)
+        End Sub
+
         ''' <summary>All objects of one type string, in seed order.</summary>
         Public Function ObjectsOfType(ByVal iObjType As String) As List(Of StandInObject)
             Return Objects.FindAll(Function(o) o.ObjType = iObjType)
