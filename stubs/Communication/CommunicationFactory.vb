@@ -155,7 +155,7 @@ Namespace com.sap.bi.et.Communication
                 lObj.ItemLib = iTemplate(0).ITEMLIB = "X"
             End If
             lObj.Html = cHtmlText
-            Dim lRole As StandInRole = If(lParam.ROLE Is Nothing OrElse lParam.ROLE.Trim() = "", Nothing, lServer.FindRole(lParam.ROLE.Trim()))
+            Dim lRole As StandInRole = lServer.FindRole(Trim(lParam.ROLE))
             If lRole IsNot Nothing Then lServer.AddToRole(lRole, lObj)
             StandInServer.Log("template " & lObj.TechName & " stored")
             eRC = 0
