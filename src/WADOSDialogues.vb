@@ -259,7 +259,7 @@ Public Class WADOSDialogues
         ElseIf (GlobalConst.MayBe30Handling) Then
             common.appl.Log.Trace.Fail("call deprecated - 3.x dialog no more available")
         End If
-        Return True
+        Return False
     End Function
     '----------------------------------------------------------------------------
     Public Shared Function InitRfcConnection(ByVal iLogon As Boolean) As Boolean

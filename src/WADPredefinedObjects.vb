@@ -231,7 +231,7 @@ Module GlobFuncDef
     ''' Binds the ANSI export. It returns nonzero on success.
     ''' </summary>
     Public Declare Function SystemParametersInfo Lib "USER32" Alias "SystemParametersInfoA" (ByVal uAction As Integer, _
-    ByVal uParam As Integer, ByRef lpvParam As Integer, ByVal fuWinIni As Integer) As Integer
+    ByVal uParam As Integer, ByVal lpvParam As Integer, ByVal fuWinIni As Integer) As Integer
 
 End Module
 

@@ -78,9 +78,11 @@ Public Class WADdlgFakeOpen
         If WADconst.WADDialogStarter.ShowDialog(CType(wadFakeOpen, System.Windows.Forms.Form), iParentForm, Nothing, Nothing) = System.Windows.Forms.DialogResult.OK Then
             cText = wadFakeOpen.TextLG
             cTechName = wadFakeOpen.TechName
+            wadFakeOpen.Dispose()
 
             Return True
         End If
+        wadFakeOpen.Dispose()
         Return False
     End Function
 
