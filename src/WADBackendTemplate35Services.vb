@@ -336,11 +336,10 @@ abortOn:
                                                ByRef eParseErrColl As Collection)
         Dim elProp As XmlElement
         Dim elItem As XmlElement
-        Dim tLeaveTech, itemTechName As String
+        Dim itemTechName As String
 
         elProp = iTemplate.PropertyTagNode
         If elProp IsNot Nothing Then
-            tLeaveTech = WebLibItem.TechName(WebItemTag.LibItem(elProp))
             elItem = iTemplate.GetItem(WebLibItem.TechName(WebItemTag.LibItem(elProp)))
             itemTechName = WebLibItem.TechName(WebItemTag.LibItem(elProp))
             MergeBEGetItemFromTables(itemTechName, itItem, itItemAttr, itItemBlobInfo, itItemBlobData)
@@ -845,10 +844,7 @@ abortOn:
     ''' <returns>True</returns>
     ''' <remarks>Ususally triggers gui screen update</remarks>
     Public Shared Function SAPGUI2front() As Boolean
-        Dim dlLock As Integer = &H2001
-        Dim dlVarTemp As Integer = 0
-        Dim dlParam As Integer = 0
-        GlobFuncDef.SystemParametersInfo(dlLock, dlVarTemp, dlParam, 0)
+        GlobFuncDef.SystemParametersInfo(GlobFuncDef.SPI_SETFOREGROUNDLOCKTIME, 0, 0, 0)
 
         ' Always returns True, so it can stand as the OrElse operand in the upload version check.
         CommunicationFactory.RSAH.RSAH_ENSURE_GUI_VISIBLE("X")
@@ -856,14 +852,12 @@ abortOn:
     End Function
 
     '''<summary>
-    ''' Ensures the gui2front
-    '''gets called and ensures backward-compatibility to previous versions.
+    ''' Hides the GUI again after SAPGUI2front
+    '''for servers older than 30A03, see UploadTemplate35Int.
     ''' </summary>
     ''' <returns>True</returns>
     ''' <remarks>Ususally triggers gui screen update</remarks>
     Private Shared Function SAPGUI2invisible() As Boolean
-        Dim li As New FixedLengthString(1) '" "
-        li.Value = " "
         ' A single space is sent rather than an empty string, following the R/3 rule noted for
         ' DEQUEUE_MODE.
         CommunicationFactory.RSAH.RSAH_ENSURE_GUI_VISIBLE(" ")

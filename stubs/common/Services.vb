@@ -34,26 +34,6 @@ Namespace com.sap.bi.et.common
             End If
         End Sub
 
-        ''' <summary>A string kept at a fixed length: padded with spaces or cut.</summary>
-        Public Class FixedLengthString
-            Private mLength As Integer
-            Private mValue As String
-
-            Public Sub New(ByVal iLength As Integer)
-                mLength = iLength
-                mValue = New String(" "c, iLength)
-            End Sub
-
-            Public Property Value() As String
-                Get
-                    Return mValue
-                End Get
-                Set(ByVal iValue As String)
-                    mValue = If(iValue, "").PadRight(mLength).Substring(0, mLength)
-                End Set
-            End Property
-        End Class
-
     End Class
 
     Public Class BExRegistryServices
