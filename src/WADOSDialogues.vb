@@ -223,20 +223,19 @@ Public Class WADOSDialogues
                                                           ByRef eText As String, _
                                                           ByRef eInfoCube As String, _
                                                           ByVal iForm As System.Windows.Forms.Form) As Boolean
-        Dim aDummy As String = common.BExObjects.BExObjectConversions.ObjType2ObjTypeString(iOSObjType)
         If (GlobalConst.TrueWAD70) Then
             '2005 07 06 new approach
-            Dim OpenWhat90 As String
+            Dim aTitle As String
             Select Case iOSObjType
                 Case common.BExObjects.BExObjectType.query
-                    OpenWhat90 = WADR3Text.WADText("079", "Open BW Query")
+                    aTitle = WADR3Text.WADText("079", "Open BW Query")
                 Case common.BExObjects.BExObjectType.view
-                    OpenWhat90 = WADR3Text.WADText("080", "Open BW Query View")
+                    aTitle = WADR3Text.WADText("080", "Open BW Query View")
                 Case Else
                     ' An unsupported type only triggers an assertion. The dialog still opens, with
                     ' a placeholder title.
                     common.appl.Log.Trace.Assert(False, "Unknown call for open dialog!" & iOSObjType.ToString)
-                    OpenWhat90 = "????"
+                    aTitle = "????"
             End Select
             common.appl.State.DialogStart(common.appl.Call.FrontEnd)
             Dim osOpenResult As OSOpenResult
@@ -244,7 +243,7 @@ Public Class WADOSDialogues
                 osOpenResult = IOpenSaveService.OpenObject(iOSObjType, _
                                 Nothing, _
                                 iForm, _
-                                OpenWhat90)
+                                aTitle)
             Catch ex As System.Exception
                 common.appl.Log.Trace.Exception(ex, "Open Save Services Failure. Breaking the Action.")
                 osOpenResult = Nothing
@@ -297,7 +296,6 @@ Public Class WADOSDialogues
         Dim r As OSOpenResult = OpenObject(iParentForm, "QU")
         If Not r Is Nothing Then
             QN = r.SelectedObjectInfo.ObjTechName
-            Dim ObjectParams As String = r.SelectedObjectInfo.ObjText
             ' IPN receives the selected object's AttributeKey.
             IPN = r.SelectedObjectInfo.AttributeKey
             Return True
