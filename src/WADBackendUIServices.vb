@@ -518,7 +518,7 @@ Public Class WADBackendUIServices
         Dim lRfcReturnCode As Integer = 0
         Dim lSMesg As String = ""
         Dim lMessageTable As Communication.RSWAD.BICS_PROV_T_MESSAGE = New com.sap.bi.et.Communication.RSWAD.BICS_PROV_T_MESSAGE
-        If WADOSDialogues.SelectQueryOrViewFromOpenDialog((CStr(WADOSDialogues.String2ObjType(iObjType))), lName, lSourceQuery, lInfoProvider, iForm) Then
+        If WADOSDialogues.SelectQueryOrViewFromOpenDialog(WADOSDialogues.String2ObjType(iObjType), lName, lSourceQuery, lInfoProvider, iForm) Then
 
             If iObjType = "QU" Then
                 ' Queries need both the name and the InfoProvider. Views further below need

@@ -91,8 +91,7 @@ Public Class WADObjectSaveContext
             Role = .SelectedFolderInfo.FolderID
             If Role Is Nothing Then Role = ""
             RoleViewID = .SelectedFolderInfo.FolderViewID
-            ' VB's = treats Nothing as equal to "", so a null view ID is stored as "".
-            If RoleViewID = CStr(Nothing) Then RoleViewID = ""
+            If RoleViewID Is Nothing Then RoleViewID = ""
             Text = .ObjectInfo.ObjText
             If Text Is Nothing Then Text = ""
             Node = .SelectedFolderInfo.FolderObjID

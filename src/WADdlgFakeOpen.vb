@@ -75,7 +75,7 @@ Public Class WADdlgFakeOpen
         If cText <> String.Empty Then wadFakeOpen.TextLG = cText
         ' The ByRef arguments are only overwritten on OK; on cancel they keep the caller's values
         ' and False is returned.
-        If WADconst.WADDialogStarter.ShowDialog(CType(wadFakeOpen, System.Windows.Forms.Form), iParentForm, Nothing, Nothing) = System.Windows.Forms.DialogResult.OK Then
+        If WADconst.WADDialogStarter.ShowDialog(wadFakeOpen, iParentForm, Nothing, Nothing) = System.Windows.Forms.DialogResult.OK Then
             cText = wadFakeOpen.TextLG
             cTechName = wadFakeOpen.TechName
             wadFakeOpen.Dispose()
