@@ -29,7 +29,7 @@ Public Class WADBackendTemplate35Services
     ' 1) TemplateLoadWithOutDialog                                                                      ===>
     '-----------------------------------------------------------------------------------------------------'
 
-#Region "TemplateLoadWithDilaog"
+#Region "TemplateLoadWithoutDialog"
 
 #Region "LoadTemplate35"
 
